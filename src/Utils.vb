@@ -1,0 +1,68 @@
+Public Module Utils
+    Public Const EMPTY As String = "empty"
+    Public Const SEMESCALAO As String = "Sem Escalão"
+
+    Public Function NomeDisciplinasMoral() As List(Of String)
+        Return New String() {"Educação Moral e Religiosa", "Religião Moral Católica", "Religião(Moral(Outras))", "Educação Moral e Religiosa Evangélica"}.ToList
+    End Function
+
+    Public Function Percent(ByVal divdendo As Double, ByVal divisor As Double) As Double
+        ' A zero divisor gives 0 instead of Infinity or NaN. Example: 3 of 12 gives 25.
+        If divisor = 0 Then Return 0
+        Return (CDbl(divdendo) / CDbl(divisor)) * 100.0
+    End Function
+
+    Public Function Divid(ByVal divdendo As Double, ByVal divisor As Double) As Double
+        If divisor = 0 Then Return 0
+        Return CDbl(divdendo) / CDbl(divisor)
+    End Function
+    ''' <summary>
+    ''' Builds a numeric format string: 2 gives "0.00", 0 gives "0".
+    ''' </summary>
+    Public Function DecimalFormat(decimalPlaces As Integer) As String
+        If decimalPlaces = 0 Then
+            Return "0"
+        Else
+            Dim str As String = "0."
+            For i As Integer = 1 To decimalPlaces
+                str = str + "0"
+            Next
+            Return str
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Trim turns Nothing into "", so Nothing counts as empty. The list match is exact and
+    ''' case-sensitive; any number below 1, such as "0.5", also counts as empty.
+    ''' </summary>
+    Public Function ISEmptyRate(eval As String) As Boolean
+        Dim vl As String = Trim(eval)
+        Dim emp() As String = {EMPTY, "0", "-1", "-2", "", "null"}
+        If emp.Contains(vl) Then Return True
+        If IsNumeric(vl) Then
+            If CDbl(vl) < 1 Then Return True
+        End If
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Markers match as case-insensitive substrings anywhere in the value. Past them, only a value
+    ''' ending in A, B or C is a band: "A" is not empty, "4" is.
+    ''' </summary>
+    Public Function ISEmptyAse(escalao As String) As Boolean
+        If String.IsNullOrWhiteSpace(escalao) Then Return True
+        Dim vl As String = Trim(escalao)
+        Dim emp() As String = {EMPTY, "0", SEMESCALAO, " ", "<s/d>"}
+        If vl.ContainsAny(emp) Then Return True
+        Dim ltr As String = escalao.Last.ToString.ToUpper
+        Dim isChar As Boolean = {"A", "B", "C"}.Contains(ltr)
+        Return Not isChar
+    End Function
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ContainsAny(source As String, values As IEnumerable(Of String)) As Boolean
+        Return values.Any(Function(x) source.IndexOf(x, StringComparison.OrdinalIgnoreCase) >= 0)
+    End Function
+
+End Module
