@@ -82,7 +82,7 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function ContaAlunosTransitaoAvaliadosTurmaGenero(idTurma As String, p As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
-        Return DaAlunosTransitaoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Genero = g).Count
+        Return DaAlunosTransitaoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Sexo = g).Count
 
     End Function
 
@@ -108,7 +108,7 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function ContaAlunosRetidoAvaliadosTurmaGenero(idTurma As String, p As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
-        Return DaAlunosRetidoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Genero = g).Count
+        Return DaAlunosRetidoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Sexo = g).Count
 
     End Function
 
@@ -131,7 +131,7 @@ Partial Public Class DataWareHouseTurmaDec
 
     Public Function ContaAlunosTurmaComSituacaoGenero(idTurma As String, sit As RegistrationSituationEnum, tipo As TipoEnsino, g As GenderEnum) As Integer
         Return Me.DAAlunosTurmaComSituacao(idTurma, sit, tipo).
-            Where(Function(x) x.Genero = g).Count()
+            Where(Function(x) x.Sexo = g).Count()
 
     End Function
 

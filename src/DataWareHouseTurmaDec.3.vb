@@ -275,7 +275,7 @@ Partial Public Class DataWareHouseTurmaDec
         ' The intended qualification is looked up for the requested period p, and only
         ' students already evaluated in that period are considered.
         Return DaAlunosAvaliadosTurma(idTurma, p, tipo).
-            Where(Function(x) h.Contains(x.Registration.HabilitacaoPretendida(p))).ToList
+            Where(Function(x) h.Contains(x.Matricula.HabilitacaoPretendida(p))).ToList
     End Function
     ''' <summary>
     ''' Número de alunos avaliados com habilitação pretendida pelo encarregado de educação
@@ -286,7 +286,7 @@ Partial Public Class DataWareHouseTurmaDec
         ' at a requested period, so this count can differ from the student set that
         ' DaAlunosComHabilitacaoTurmaEncarregadoDeEducacao builds for a given period. Students
         ' are counted once per distinct Number.
-        Return students.Where(Function(x) h.Contains(x.Registration.HabilitacaoPretendida(x.Registration.GetCurrentDefinitivePeriod))).
+        Return students.Where(Function(x) h.Contains(x.Matricula.HabilitacaoPretendida(x.Matricula.GetCurrentDefinitivePeriod))).
                     Select(Function(x) x.Number).Distinct().Count()
     End Function
 
@@ -396,7 +396,7 @@ Partial Public Class DataWareHouseTurmaDec
         ' Only averages that are non-empty, not positive and numeric reach CDbl, so
         ' qualitative classifications never get converted.
         Return DaAlunosTurma(idTurma, periodo, tipo).SelectMany(Function(x) x.Disciplinas).
-            Where(Function(y) y.IsNegative And y.Equals(disciplina)).
+            Where(Function(y) y.IsNegative And y.Nome = disciplina).
             Select(Function(z) New RateAnalize(z)).
             Select(Function(f) f.Media).
             Where(Function(a) Not a.IsEmpty AndAlso a.Positive = False AndAlso IsNumeric(a.Classification)).

@@ -140,7 +140,7 @@ Partial Public Class DataWareHouseTurmaDec
             ' Only the first row per class, subject and period is taken. Rows are summed across
             ' periods: First with 30 given and Second with 28 gives Dadas 58, labelled Second.
             Dim f = (From x In ListaAulasPrevistasDadas
-                     Where x.Turma = idTurma AndAlso
+                     Where x.IDTurma = idTurma AndAlso
                               x.Disciplina = disciplina AndAlso
                               x.Periodo = i).FirstOrDefault
 
@@ -155,9 +155,9 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function DaAlunosProcesso(listaProcessos As List(Of String)) As List(Of Student)
-        ' Students are matched by NProcesso, not Number. An empty list gives no students and so
+        ' Students are matched by Number. An empty list gives no students and so
         ' zero counts.
-        Return Students.Where(Function(x) listaProcessos.Contains(x.NProcesso)).ToList
+        Return Students.Where(Function(x) listaProcessos.Contains(x.Number)).ToList
     End Function
     Public Function ComNota(level As LevelEnum, periodo As PeriodsEnum, nota() As String, listaNumerosProcesso As List(Of String)) As Integer
         ' Sum(Function(s) 1) counts matching Student entries without removing repeats, unlike

@@ -131,42 +131,42 @@ Partial Public Class DataWareHouseTurmaDec
     Private Function ContaTotalNotasNumericasTurma(ByVal idTurma As String, periodo As PeriodsEnum, tipo As TipoEnsino) As Integer
         ' Sums each student's count of negative numeric grades for the period, so a student
         ' with 3 negatives adds 3.
-        Dim soma = DaAlunosAvaliadosTurma(idTurma, periodo, tipo).Sum(Function(x) x.GetMatricula.GetNegativaNumber(periodo))
+        Dim soma = DaAlunosAvaliadosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(periodo))
         Return soma
     End Function
 
     Private Function ContaNotasTurmaGenero(ByVal idTurma As String, ByVal periodo As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
         Dim soma = DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
-            Function(x) x.GetMatricula.GetNegativaNumber(periodo))
+            Function(x) x.Matricula.GetNegativaNumber(periodo))
         Return soma
     End Function
 
     Private Function ContaPositivasTurmaGenero(ByVal idTurma As String, ByVal periodo As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
         Dim soma = DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
-            Function(x) x.GetMatricula.GetPositivaNumber(periodo))
+            Function(x) x.Matricula.GetPositivaNumber(periodo))
         Return soma
     End Function
 
     Private Function ContaTotalNotasTurmaNaoNumericas(ByVal idTurma As String, periodo As PeriodsEnum, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurma(idTurma, periodo, tipo).Sum(Function(x) x.GetMatricula.GetNegativaString(periodo))
+        Dim soma = DaAlunosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaString(periodo))
 
         Return soma
     End Function
 
     Private Function ContaNotasTurmaComAseENota(ByVal idTurma As String, p As PeriodsEnum, nota As String(), escalaoAse As String, tipo As TipoEnsino) As Integer
         Dim soma = DaAlunosTurmaComAseENota(idTurma, p, nota, escalaoAse, tipo).Sum(
-            Function(x) x.GetMatricula.GetNegativaNumber(p))
+            Function(x) x.Matricula.GetNegativaNumber(p))
         Return soma
     End Function
 
     Private Function ContaNotasTurmaComAse(ByVal idTurma As String, p As PeriodsEnum, escalaoAse As String, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(Function(x) x.GetMatricula.GetNegativaNumber(p))
+        Dim soma = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(p))
         Return soma
     End Function
 
     Private Function ContaNotasTurmaComApoio(ByVal idTurma As String, p As PeriodsEnum, escalaoAse As String, tipo As TipoEnsino) As Integer
         Dim soma = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(
-                Function(x) x.GetMatricula.GetNegativaNumber(p))
+                Function(x) x.Matricula.GetNegativaNumber(p))
         Return soma
     End Function
 
@@ -191,7 +191,7 @@ Partial Public Class DataWareHouseTurmaDec
     Public Function ContaAlunosNaoAvaliadosTurmaGenero(ByVal idTurma As String, p As PeriodsEnum, tipo As TipoEnsino, g As GenderEnum) As Integer
         ' Applies the gender filter to the not-assessed students, so this counts only students
         ' who are both unassessed and of gender g.
-        Dim count = DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Count(Function(x) x.Gender = g)
+        Dim count = DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Sexo = g).Count()
         Return count
     End Function
 
@@ -204,8 +204,8 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function DaAlunosTurma(ByVal idTurma As String, tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.GetMatricula().IDClasse, idTurma)) _
-            .Where(Function(x) x.Matricula.Kind = tipo) _
+        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma)) _
+            .Where(Function(x) x.Matricula.Tipo = tipo) _
             .ToList
         Return ListaAlunos
     End Function
@@ -216,9 +216,9 @@ Partial Public Class DataWareHouseTurmaDec
         ' The comparison is strict, so a student enrolled on the period's end date is
         ' excluded.
         Dim dataFim = DataPeriodoFim(p, idTurma)
-        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.GetMatricula().IDClasse, idTurma) _
-                                                            AndAlso student.GetMatricula().Kind = tipo _
-                                                            AndAlso student.Matricula.DateEnroll < dataFim) _
+        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma) _
+                                                            AndAlso student.Matricula.Tipo = tipo _
+                                                            AndAlso student.Matricula.Data < dataFim) _
             .ToList
         Return ListaAlunos
     End Function
@@ -241,14 +241,14 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Private Function DaAlunosTurmaGenero(ByVal idTurma As String, ByVal genero As GenderEnum, tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = DaAlunosTurma(idTurma, tipo).Where(Function(student) student.Gender = genero).ToList()
+        Dim ListaAlunos = DaAlunosTurma(idTurma, tipo).Where(Function(student) student.Sexo = genero).ToList()
         Return ListaAlunos
     End Function
 
     Public Function DaAlunosTurmaGeneroComSituacaoMatricula(ByVal idTurma As String, ByVal genero As GenderEnum, p As PeriodsEnum,
                                                             tipo As TipoEnsino) As List(Of Student)
         Dim ListaAlunos = DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(
-            Function(student) student.Gender = genero).ToList()
+            Function(student) student.Sexo = genero).ToList()
         Return ListaAlunos
     End Function
 

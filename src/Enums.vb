@@ -25,6 +25,11 @@ Public Enum PeriodsEnum
     First = 1
     Second = 2
     Third = 3
+    ''' <summary>
+    ''' Final and secondCiclo stand for Third: the first period with a pass or retain outcome.
+    ''' </summary>
+    Final = 3
+    secondCiclo = 3
     Exam = 4
     Exam2 = 5
     CIF = 6

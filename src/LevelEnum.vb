@@ -161,4 +161,15 @@ Public Structure LevelEnum
 
     End Sub
 
+    ''' <summary>
+    ''' Levels are equal when their IDs are.
+    ''' </summary>
+    Public Shared Operator =(a As LevelEnum, b As LevelEnum) As Boolean
+        Return a.ID = b.ID
+    End Operator
+
+    Public Shared Operator <>(a As LevelEnum, b As LevelEnum) As Boolean
+        Return a.ID <> b.ID
+    End Operator
+
 End Structure

@@ -60,6 +60,42 @@ Public Module Utils
         Return Not isChar
     End Function
 
+    ''' <summary>
+    ''' True when the grade exists, is not empty and is positive.
+    ''' </summary>
+    Public Function FindNota(valor As Nota) As Boolean
+        Return valor IsNot Nothing AndAlso Not valor.IsEmpty() AndAlso valor.Positive
+    End Function
+
+    ''' <summary>
+    ''' The score of a grade text: a number reads as itself, and the qualitative grades of the 1.º
+    ''' ciclo as the 1 to 5 scale, Muito Bom (MB) 5, Bom (B) 4, Suficiente (S) 3 and Insuficiente
+    ''' (I) 2. Any other text scores 0.
+    ''' </summary>
+    Public Function GetScoreFromString(classification As String) As Double
+        If IsNumeric(classification) Then Return CDbl(classification)
+        Select Case UCase(Trim(classification))
+            Case "MUITO BOM", "MB" : Return 5
+            Case "BOM", "B" : Return 4
+            Case "SUFICIENTE", "S" : Return 3
+            Case "INSUFICIENTE", "I" : Return 2
+        End Select
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Class ids match when equal once trimmed, or when both are numbers of the same value, so
+    ''' "07" matches "7".
+    ''' </summary>
+    Public Function ISSameClass(idClasse As String, idTurma As String) As Boolean
+        If Trim(idClasse) = Trim(idTurma) Then Return True
+        Return IsNumeric(idClasse) AndAlso IsNumeric(idTurma) AndAlso Val(idClasse) = Val(idTurma)
+    End Function
+
+    Public Function HabInList(student As Entities.Student, h As HabEnum(), habilitacaoMaisAlta As Boolean) As Boolean
+        Return student.ISInHabilitacoes(h, habilitacaoMaisAlta)
+    End Function
+
     <System.Runtime.CompilerServices.Extension()>
     Public Function ContainsAny(source As String, values As IEnumerable(Of String)) As Boolean
         Return values.Any(Function(x) source.IndexOf(x, StringComparison.OrdinalIgnoreCase) >= 0)

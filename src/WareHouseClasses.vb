@@ -49,6 +49,20 @@ Public Class Nota
             Return Me.Period = period AndAlso Me.Modulo IsNot Nothing AndAlso Me.Modulo.Codigo = codModulo
         End If
     End Function
+
+    ''' <summary>
+    ''' True when this grade is the grade nota, compared as text.
+    ''' </summary>
+    Public Function ReferentToTypeExam(nota As String) As Boolean
+        Return Classification = nota
+    End Function
+
+    ''' <summary>
+    ''' True when the grade records an absence, "F" or "Faltou" in any case, such as a missed exam.
+    ''' </summary>
+    Public Function IsAbsent() As Boolean
+        Return {"F", "FALTOU"}.Contains(UCase(Trim(Classification)))
+    End Function
 End Class
 
 Public Class Professor
@@ -118,9 +132,55 @@ Public Class Registration
         End Get
     End Property
 #End Region
+    ''' <summary>
+    ''' The qualification intended by the guardian (encarregado de educação), per period.
+    ''' </summary>
+    Public Property HabilitacoesPretendidas As New Dictionary(Of PeriodsEnum, HabEnum)
+
+    ''' <summary>
+    ''' The student this enrolment belongs to, set when it is assigned to Student.Matricula; the
+    ''' grade counters below read that student's grades.
+    ''' </summary>
+    Friend Property Aluno As Entities.Student
+
     Public Sub New()
 
     End Sub
+
+    ''' <summary>
+    ''' The intended qualification recorded for period p; 0, which names no member, when none is.
+    ''' </summary>
+    Public Function HabilitacaoPretendida(p As PeriodsEnum) As HabEnum
+        Dim h As HabEnum
+        HabilitacoesPretendidas.TryGetValue(p, h)
+        Return h
+    End Function
+
+    ''' <summary>
+    ''' The latest of the three periods in which the student has a grade; First when there is none.
+    ''' </summary>
+    Public Function GetCurrentDefinitivePeriod() As PeriodsEnum
+        Dim periodos = {PeriodsEnum.Third, PeriodsEnum.Second}
+        Return periodos.FirstOrDefault(Function(p) Aluno.CountRatesAluno(p) > 0, PeriodsEnum.First)
+    End Function
+
+    ''' <summary>
+    ''' The number of the student's negative numeric grades in period p.
+    ''' </summary>
+    Public Function GetNegativaNumber(p As PeriodsEnum) As Integer
+        Return Aluno.GetNegativas(p).Count(Function(n) IsNumeric(n.Classification))
+    End Function
+
+    Public Function GetPositivaNumber(p As PeriodsEnum) As Integer
+        Return Aluno.GetPositivas(p).Count(Function(n) IsNumeric(n.Classification))
+    End Function
+
+    ''' <summary>
+    ''' The number of the student's negative grades in period p that are not numeric (qualitative).
+    ''' </summary>
+    Public Function GetNegativaString(p As PeriodsEnum) As Integer
+        Return Aluno.GetNegativas(p).Count(Function(n) Not IsNumeric(n.Classification))
+    End Function
 
     ''' <summary>
     ''' Every property not taken here keeps its default value and has to be set afterwards.
