@@ -121,7 +121,7 @@ Public Structure LevelEnum
     ''' </summary>
     Public Shared Function TryGetLevelByID(id As Integer) As LevelEnum?
         Dim dico As Dictionary(Of Integer, Integer) = All.ToDictionary(Function(k) k.ID, Function(v) v.OrdemDeVisualizacao)
-        TryGetLevelByID = If(dico.ContainsKey(id), All(dico(id)), Nothing)
+        TryGetLevelByID = If(dico.ContainsKey(id), CType(All(dico(id)), LevelEnum?), Nothing)
     End Function
 
     ''' <summary>
