@@ -8,10 +8,6 @@ Friend Module AlunosAux
     Public ReadOnly SoI As AbsenceTypeEnum() = {AbsenceTypeEnum.I}
     Public ReadOnly IeJ As AbsenceTypeEnum() = {AbsenceTypeEnum.I, AbsenceTypeEnum.J}
 
-    Public Function Nums(l As IEnumerable(Of Student)) As String()
-        Return l.Select(Function(x) x.Number).ToArray()
-    End Function
-
     Public Function Lim(disciplina As String, max As Integer) As Dictionary(Of String, Integer)
         Return New Dictionary(Of String, Integer) From {{disciplina, max}}
     End Function

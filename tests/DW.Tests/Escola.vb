@@ -26,6 +26,13 @@ Public Module Escola
             .Situation = RegistrationSituationEnum.Registred, .Evaluations = notas.ToList()}
     End Function
 
+    ''' <summary>
+    ''' The students' process numbers, in order.
+    ''' </summary>
+    Public Function Nums(alunos As IEnumerable(Of Student)) As String()
+        Return alunos.Select(Function(x) x.Number).ToArray()
+    End Function
+
     Public Function Pai(h As HabEnum) As Parent
         Return New Parent With {.Nome = "Pai", .Habilitacao = h}
     End Function

@@ -2,10 +2,6 @@ Imports Xunit
 Imports DW.Entities
 
 Friend Module WareHouseTestsHelp
-    Function Nums(s As IEnumerable(Of Student)) As String()
-        Return s.Select(Function(x) x.Number).ToArray()
-    End Function
-
     Function Totais(a As WareHouse.AulasPrevistasDadas) As (Integer, Integer, Integer)
         Return (a.Previstas, a.Dadas, a.LimiteDeFaltas)
     End Function
