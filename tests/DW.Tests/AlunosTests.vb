@@ -2,8 +2,6 @@ Imports Xunit
 Imports DW.Entities
 
 Friend Module AlunosAux
-    Public ReadOnly F As PeriodsEnum = PeriodsEnum.First
-    Public ReadOnly S As PeriodsEnum = PeriodsEnum.Second
     Public ReadOnly FimP1 As Date = #2024-12-17#
     Public ReadOnly SoI As AbsenceTypeEnum() = {AbsenceTypeEnum.I}
     Public ReadOnly IeJ As AbsenceTypeEnum() = {AbsenceTypeEnum.I, AbsenceTypeEnum.J}

@@ -16,6 +16,8 @@ Imports DW.Entities.Parents
 Public Module Escola
 
     Public ReadOnly InicioAno As New Date(2024, 9, 12)
+    Public ReadOnly F As PeriodsEnum = PeriodsEnum.First
+    Public ReadOnly S As PeriodsEnum = PeriodsEnum.Second
 
     Public Function Nota(p As PeriodsEnum, classificacao As String, positiva As Boolean, Optional modulo As String = Nothing) As Nota
         Return New Nota(p, CType(1000 + CInt(p), PeriodsOrgEnum), classificacao, positiva, "", If(modulo Is Nothing, Nothing, New Modulo With {.Codigo = modulo, .Descricao = modulo}), 0)
@@ -59,7 +61,6 @@ Public Module Escola
     End Function
 
     Public Function Criar() As WareHouse
-        Dim F = PeriodsEnum.First, S = PeriodsEnum.Second
         Dim wh As New WareHouse()
         wh.Year = New AcademicYear With {.Year = 2024, .PeriodDatesNew = New Dictionary(Of PeriodsOrgEnum, AcademicYear.PeriodDate) From {
             {PeriodsOrgEnum.First, New AcademicYear.PeriodDate With {.Begin = InicioAno, .Finish = New Date(2024, 12, 17)}},
