@@ -19,10 +19,11 @@ Public Class DataWareHouseApoiosDec
     End Function
 
     ''' <summary>
-    ''' The supports of the student with process number numeroAluno; none without support data.
+    ''' The supports of the student with process number numeroAluno, compared as numbers, so "0715"
+    ''' is 715; none without support data.
     ''' </summary>
     Public Function DaDisciplinasQueAlunoTemApoio(numeroAluno As Integer) As List(Of ApoiosWareHouse.Apoio)
         If Apoios Is Nothing Then Return New List(Of ApoiosWareHouse.Apoio)
-        Return Apoios.Apoios.Where(Function(x) x.NumeroProcesso = numeroAluno.ToString()).ToList()
+        Return Apoios.Apoios.Where(Function(x) IsNumeric(x.NumeroProcesso) AndAlso Val(x.NumeroProcesso) = numeroAluno).ToList()
     End Function
 End Class

@@ -397,7 +397,7 @@ Partial Public Class DataWareHouseTurmaDec
         ' qualitative classifications never get converted.
         Return DaAlunosTurma(idTurma, periodo, tipo).SelectMany(Function(x) x.Disciplinas).
             Where(Function(y) y.IsNegative And y.Nome = disciplina).
-            Select(Function(z) New RateAnalize(z)).
+            Select(Function(z) New RateAnalize(z, periodo)).
             Select(Function(f) f.Media).
             Where(Function(a) Not a.IsEmpty AndAlso a.Positive = False AndAlso IsNumeric(a.Classification)).
             Select(Function(s) CDbl(s.Classification)).Mean()

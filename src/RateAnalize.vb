@@ -5,16 +5,16 @@ Imports DW.Entities
 ''' </summary>
 Public Class RateAnalize
     ''' <summary>
-    ''' The mean of the enrolment's non-empty numeric grades, as a grade that is positive unless the
-    ''' enrolment has a negative grade. With no numeric grade the classification is empty.
+    ''' The mean of the enrolment's non-empty numeric grades of the period, as a grade that is
+    ''' positive unless one of them is negative. With no numeric grade the classification is empty.
     ''' </summary>
     Public ReadOnly Property Media As Nota
 
-    Public Sub New(disciplina As MatriculaDisciplina)
-        Dim valores = disciplina.Evaluations.Where(Function(n) Not n.IsEmpty() AndAlso IsNumeric(n.Classification)).Select(Function(n) CDbl(n.Classification))
+    Public Sub New(disciplina As MatriculaDisciplina, periodo As PeriodsEnum)
+        Dim notas = disciplina.Evaluations.Where(Function(n) n.Period = periodo AndAlso Not n.IsEmpty() AndAlso IsNumeric(n.Classification))
         Media = New Nota With {
-            .Classification = If(valores.Any(), valores.Average().ToString(), Utils.EMPTY),
-            .Positive = Not disciplina.IsNegative
+            .Classification = If(notas.Any(), notas.Average(Function(n) CDbl(n.Classification)).ToString(), Utils.EMPTY),
+            .Positive = notas.All(Function(n) n.Positive)
         }
     End Sub
 End Class

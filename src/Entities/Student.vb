@@ -492,14 +492,19 @@ Namespace Entities
 
         ''' <summary>
         ''' The higher qualification of the parents: HabEnum numbers run backwards, so it is the
-        ''' smallest known one (1 to 10). FormacaoDesconhecida when none is known.
+        ''' smallest known one (1 to 10). When none is known, Outra if a parent has Outra, else
+        ''' FormacaoDesconhecida.
         ''' </summary>
         Public Function DaHabilitacaoMaisAltaDosPais() As HabEnum
-            Return HabilitacoesConhecidas().DefaultIfEmpty(HabEnum.FormacaoDesconhecida).Min()
+            Return HabilitacoesConhecidas().DefaultIfEmpty(HabilitacaoNaoConhecida()).Min()
         End Function
 
         Public Function DaHabilitacaoMaisBaixaDosPais() As HabEnum
-            Return HabilitacoesConhecidas().DefaultIfEmpty(HabEnum.FormacaoDesconhecida).Max()
+            Return HabilitacoesConhecidas().DefaultIfEmpty(HabilitacaoNaoConhecida()).Max()
+        End Function
+
+        Private Function HabilitacaoNaoConhecida() As HabEnum
+            Return If(Pais.Any(Function(x) x.Habilitacao = HabEnum.Outra), HabEnum.Outra, HabEnum.FormacaoDesconhecida)
         End Function
 
         Private Function HabilitacoesConhecidas() As IEnumerable(Of HabEnum)
@@ -583,14 +588,16 @@ Namespace Entities
 
         ''' <summary>
         ''' The student's subjects, among disciplinasQueContam (Nothing or empty takes all), whose
-        ''' absences reached or passed their limit in limites (AtingiuUltrapassouLimite) or half of
-        ''' it (AtingiuUltrapassouMetade).
+        ''' absences reached or passed their limit in limites, or half of it for the Metade types.
+        ''' An exact type (AtingiuMetade, UltrapassouMetade, AtingiuLimite, UltrapassouLimite)
+        ''' keeps only the entries of that Tipo.
         ''' </summary>
         Public Function GetDisciplineLimite(tipo As LimiteFaltasTipo, dataMin As DateTime, dataMax As DateTime, types As AbsenceTypeEnum(), limites As Dictionary(Of String, Integer), disciplinasQueContam As String(), idsFaltasIgnorar As List(Of Integer)) As List(Of AtingiuLimitesFaltas)
-            Dim metade = tipo = LimiteFaltasTipo.AtingiuUltrapassouMetade
+            Dim metade = {LimiteFaltasTipo.AtingiuMetade, LimiteFaltasTipo.UltrapassouMetade, LimiteFaltasTipo.AtingiuUltrapassouMetade}.Contains(tipo)
+            Dim exato = {LimiteFaltasTipo.AtingiuMetade, LimiteFaltasTipo.UltrapassouMetade, LimiteFaltasTipo.AtingiuLimite, LimiteFaltasTipo.UltrapassouLimite}.Contains(tipo)
             Return Disciplinas.Where(Function(d) limites.ContainsKey(d.Nome) AndAlso (disciplinasQueContam Is Nothing OrElse Not disciplinasQueContam.Any() OrElse disciplinasQueContam.Contains(d.Nome))).
                 GroupBy(Function(d) d.Nome).Select(Function(g) LimiteAtingido(g.First(), Nothing, CountAbsences(g.Key, dataMin, dataMax, types, idsFaltasIgnorar), limites(g.Key), metade)).
-                Where(Function(x) x IsNot Nothing).ToList()
+                Where(Function(x) x IsNot Nothing AndAlso (Not exato OrElse x.Tipo = tipo)).ToList()
         End Function
 
         ''' <summary>

@@ -16,6 +16,11 @@ Public Class AlunosAnoENivelTests
 
     <Fact> Public Sub VistasDoAnoEDoNivel()
         Dim wh = Escola.Criar()
+        ' Class 21, 8.º ano Matemática, 1st term: 2-, 4, an empty grade, and a student without the subject.
+        For Each n In {Nota(F, "2", False), Nota(F, "4", True), Nota(F, Utils.EMPTY, False), Nothing}
+            wh.Students.Add(Aluno("30" & wh.Students.Count, "Aluno", GenderEnum.Male, "21", LevelEnum.Y8, TipoEnsino.Regular, InicioAno, RegistrationSituationEnum.Registred, InicioAno,
+                If(n Is Nothing, Disciplina("Inglês", 21, Nota(F, "3", True)), Disciplina("Matemática", 21, n))))
+        Next
         Assert.Equal({"Português", "Matemática", "Inglês"}, wh.GetDisciplinesComNotaNumericaAnoPeriodoAlunosAvaliados(LevelEnum.Y7.ID, F))
         Assert.Equal({"Programação"}, wh.GetDisciplinesComNotaNumericaAnoPeriodoAlunosAvaliados(LevelEnum.Y10Pro.ID, F))
 
@@ -30,6 +35,9 @@ Public Class AlunosAnoENivelTests
         ' Filipe is judged once, on his first Programação grade (14), over his two grades.
         Assert.Equal(50.0, dw.PercentagemPositivasTurmaNivelDisciplina("2", 101, "Programação", F, TipoEnsino.Profissional))
         Assert.Equal(0.0, dw.PercentagemNegativasTurmaNivelDisciplina("2", 101, "Programação", F, TipoEnsino.Profissional))
+        Assert.Equal(1.0, dw.ContaNegativasTurmaNivelDisciplina("21", LevelEnum.Y8.ID, "Matemática", F, TipoEnsino.Regular))
+        Assert.Equal(50.0, dw.PercentagemNegativasTurmaNivelDisciplina("21", LevelEnum.Y8.ID, "Matemática", F, TipoEnsino.Regular))
+        Assert.Equal(50.0, dw.PercentagemPositivasTurmaNivelDisciplina("21", LevelEnum.Y8.ID, "Matemática", F, TipoEnsino.Regular))
 
         ' Inglês, 1st term: 3, 4, 3, Bom.
         Dim d = dw.PercentagemNotaTurmaNivelDisciplinaDicionario("1", 11, "Inglês", F, TipoEnsino.Regular, New Dictionary(Of String, List(Of String)))
@@ -198,6 +206,16 @@ Public Class AlunosFaltasTests
         Assert.Equal("Português (6/12)", a.DescricaoDisciplina())
         Assert.Equal(LimiteFaltasTipo.UltrapassouMetade, metade(11).Single().Faltas.Single().Tipo)
         Assert.Empty(metade(13))
+        ' An exact type keeps only its own entries: Português 6 of 6, Matemática 2 of 4.
+        Dim carla = al.Single(Function(x) x.Number = "103")
+        carla.Disciplinas(1).Faltas.AddRange({New Falta(31, #2024-11-07#, "", "", AbsenceTypeEnum.I, Nothing), New Falta(32, #2024-11-08#, "", "", AbsenceTypeEnum.I, Nothing)})
+        Dim limites As New Dictionary(Of String, Integer) From {{"Português", 6}, {"Matemática", 4}}
+        Dim porTipo = Function(t As LimiteFaltasTipo) String.Join(";", carla.GetDisciplineLimite(t, Escola.InicioAno, FimP1, SoI, limites, Nothing, Nothing).Select(Function(x) x.DescricaoDisciplina() & " " & x.Tipo.ToString()))
+        Assert.Equal("", porTipo(LimiteFaltasTipo.UltrapassouLimite))
+        Assert.Equal("Português (6/6) AtingiuLimite", porTipo(LimiteFaltasTipo.AtingiuLimite))
+        Assert.Equal("Matemática (2/4) AtingiuMetade", porTipo(LimiteFaltasTipo.AtingiuMetade))
+        Assert.Equal("Português (6/6) UltrapassouMetade", porTipo(LimiteFaltasTipo.UltrapassouMetade))
+        Assert.Equal("Português (6/6) UltrapassouMetade;Matemática (2/4) AtingiuMetade", porTipo(LimiteFaltasTipo.AtingiuUltrapassouMetade))
     End Sub
 
     <Fact> Public Sub FaltasFiltradasPorTipoIdsEDatas()

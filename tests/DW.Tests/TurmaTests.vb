@@ -219,8 +219,13 @@ Public Class TurmaNegativasTests
 
     <Fact>
     Public Sub MediaNegativasTurmaDisciplina_MediaDaMatriculaNegativa()
-        ' Each failing enrolment contributes its RateAnalize mean: Ana (2, 2) 2, Carla (1, 2) 1.5.
-        Assert.Equal(1.75, Dw().MediaNegativasTurmaDisciplina("1", "Matemática", F, R), 9)
+        ' Each failing enrolment contributes the mean of the period's grades when it is negative.
+        ' 106 fails the 1st period (2) and passes the 2nd (5).
+        Dim wh = Escola.Criar()
+        wh.Students.Add(Novo("106", RegistrationSituationEnum.Registred, Disciplina("Matemática", 1, Nota(F, "2", False), Nota(S, "5", True))))
+        ' 1st: Ana 2, Carla 1, 106 2. 2nd: Ana 2, Carla 2.
+        Assert.Equal(5.0 / 3, Dw(wh).MediaNegativasTurmaDisciplina("1", "Matemática", F, R), 9)
+        Assert.Equal(2.0, Dw(wh).MediaNegativasTurmaDisciplina("1", "Matemática", S, R), 9)
     End Sub
 
 End Class
@@ -254,6 +259,15 @@ Public Class TurmaContextoTests
         ' Positive grades only: Ana 4, 3; Bruno 5, 5, 4.
         Assert.Equal(21.0 / 5.0, d.MediaTurmaHabilitacao("1", F, h, True, R), 9)
         Assert.Equal(14.0 / 3.0, d.MediaTurmaHabilitacao("1", F, h, False, R), 9)
+        ' With no qualification from 1 to 10, parents recorded as Outra are read as Outra.
+        Dim outra = Novo("111", RegistrationSituationEnum.Registred)
+        outra.Pais.AddRange({Pai(HabEnum.Outra), Pai(HabEnum.Outra)})
+        Dim desconhecida = Novo("113", RegistrationSituationEnum.Registred)
+        desconhecida.Pais.AddRange({Pai(HabEnum.FormacaoDesconhecida), Pai(HabEnum.FormacaoDesconhecida)})
+        Dim alunos = {outra, desconhecida}
+        Assert.Equal("111", Numeros(alunos.ComHabilitacaoPais({HabEnum.Outra}, True)))
+        Assert.Equal("111", Numeros(alunos.ComHabilitacaoPais({HabEnum.Outra}, False)))
+        Assert.Equal("113", Numeros(alunos.ComHabilitacaoPais({HabEnum.FormacaoDesconhecida}, True)))
     End Sub
 
     <Fact>

@@ -218,6 +218,11 @@ Public Class WareHouseSupportsTests
         Dim r = New DataWareHouseTurmaDec(wh).ShowAlunosComRelatoriosDeApoio("1", PeriodsEnum.First, TipoEnsino.Regular)
         Assert.Equal(("103", "Carla"), (r.Single().Item1, r.Single().Item2))
         Assert.Equal({"Apoio ao Estudo - Matemática"}, r.Single().Item3)
+        ' A process number written with a leading zero still finds its supports.
+        wh.Students.Add(Novo("0715", RegistrationSituationEnum.Registred))
+        wh.Apoios.Apoios.Add(New ApoiosWareHouse.Apoio With {.NumeroProcesso = "0715", .Grupo = "Apoio Educativo", .Disciplina = "Ciências Naturais"})
+        r = New DataWareHouseTurmaDec(wh).ShowAlunosComRelatoriosDeApoio("1", PeriodsEnum.First, TipoEnsino.Regular)
+        Assert.Equal({"Apoio Educativo - Ciências Naturais"}, r.Single(Function(t) t.Item1 = "0715").Item3)
     End Sub
 
     <Fact>
