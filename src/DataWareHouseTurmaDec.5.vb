@@ -260,7 +260,7 @@ Partial Public Class DataWareHouseTurmaDec
     Public Function ContaNegativasTurmaNivelDisciplina(ByVal idTurma As String, ByVal idAno As Integer, ByVal disciplina As String, ByVal periodo As PeriodsEnum, ByVal tipo As TipoEnsino) As Double
         ' This counts students, once each, who have a grade in the subject and whose grade fails
         ' Utils.FindNota, among students at the given level.
-        Return DaAlunosTurma(idTurma, periodo, tipo).Where(Function(x) x.Matricula.Level.ID = idAno).Where(Function(y) y.GetValue(periodo, disciplina) IsNot Nothing AndAlso Utils.FindNota(y.GetValue(periodo, disciplina)) = False).Count()
+        Return DaAlunosTurma(idTurma, periodo, tipo).Where(Function(x) x.Matricula.Level.ID = idAno).Select(Function(y) y.GetValue(periodo, disciplina)).Where(Function(n) n IsNot Nothing AndAlso Utils.FindNota(n) = False).Count()
     End Function
 
 #End Region
