@@ -53,10 +53,9 @@ Partial Public Class DataWareHouseTurmaDec
     Public Function PercentagemNotasDisciplinaTurmaAlunosAvaliados(idTurma As String, disciplina As String,
                                                     periodo As PeriodsEnum, notas As String(),
                                                     tipo As TipoEnsino) As Double
-        ' The numerator only covers evaluated students, while the denominator is the same
-        ' class total used by PercentagemNotasDisciplinaTurma.
+        ' Both the numerator and the denominator are restricted to evaluated students.
         Return Utils.Percent(ContaNotasTurmaDisciplinaAlunosAvaliados(idTurma, disciplina, periodo, notas, tipo),
-                             ContaTotalNotasTurmaDisciplina(idTurma, disciplina, periodo, tipo))
+                             ContaTotalNotasTurmaDisciplinaAlunosAvaliados(idTurma, disciplina, periodo, tipo))
     End Function
 
     Public Function PercentagemNotasNumericasDisciplinaTurmaAlunosAvaliados(idTurma As String, disciplina As String,
@@ -105,7 +104,7 @@ Partial Public Class DataWareHouseTurmaDec
 
         Dim insucesso = students.SelectMany(Function(x) x.DaNotas(periodo).Where(Function(n) Not n.Positive And Not n.IsEmpty())).Count()
 
-        Return Utils.Percent(sucesso, insucesso)
+        Return Utils.Percent(sucesso, sucesso + insucesso)
 
     End Function
 
@@ -120,7 +119,7 @@ Partial Public Class DataWareHouseTurmaDec
             SelectMany(Function(x) x.DaNotas(periodo).Where(Function(n) n.Positive And Not n.IsEmpty())).Count()
         Dim insucesso = DaAlunosComHabilitacaoTurma(idTurma, h, habilitacaoMaisAlta, periodo, tipo).
             SelectMany(Function(x) x.DaNotas(periodo).Where(Function(n) Not n.Positive And Not n.IsEmpty())).Count()
-        Return Utils.Percent(sucesso, insucesso)
+        Return Utils.Percent(insucesso, sucesso + insucesso)
     End Function
 
     Public Function ContaNegativasTurmaDisciplina(idTurma As String,
@@ -269,7 +268,7 @@ Partial Public Class DataWareHouseTurmaDec
         Dim sucesso = alunos.SelectMany(Function(x) x.DaNotas(periodo).Where(Function(n) n.Positive And Not n.IsEmpty())).Count()
         Dim insucesso = alunos.SelectMany(Function(x) x.DaNotas(periodo).Where(Function(n) Not n.Positive And Not n.IsEmpty())).Count()
 
-        Return Utils.Percent(sucesso, insucesso)
+        Return Utils.Percent(sucesso, sucesso + insucesso)
     End Function
     Private Function DaAlunosComHabilitacaoTurmaEncarregadoDeEducacao(idTurma As String, h As HabEnum(), p As PeriodsEnum, tipo As TipoEnsino) As List(Of Student)
         ' The intended qualification is looked up for the requested period p, and only

@@ -5,9 +5,8 @@ Partial Public Class DataWareHouseTurmaDec
     Inherits WareHouse
 
     Public Function PercentagemAlunosComNotaHabilitacoesPaisTurma(idTurma As String, p As PeriodsEnum, nota As String(), h As HabEnum(), habilitacaoMaisAlta As Boolean, tipo As TipoEnsino) As Double
-        ' The numerator counts distinct student numbers. The denominator is the raw Count of the
-        ' same DaAlunosComNota list.
-        Return Utils.Percent(ContaAlunosComNotaAnoHabilitacaoPaisTurma(idTurma, p, nota, h, habilitacaoMaisAlta, tipo), DaAlunosComNota(idTurma, p, nota, tipo).Count)
+        ' Both counts are of distinct student numbers in the same DaAlunosComNota list.
+        Return Utils.Percent(ContaAlunosComNotaAnoHabilitacaoPaisTurma(idTurma, p, nota, h, habilitacaoMaisAlta, tipo), DaAlunosComNota(idTurma, p, nota, tipo).CountDistinct)
     End Function
 
     Public Function ContaAlunosComNotaAnoHabilitacaoPaisTurma(idTurma As String, p As PeriodsEnum, nota() As String, h() As HabEnum, habilitacaoMaisAlta As Boolean, tipo As TipoEnsino) As Integer

@@ -163,7 +163,7 @@ Partial Public Class DataWareHouseTurmaDec
         ' Positive and negative grades are counted one by one, not per student.
         Dim positivas = alunos.SelectMany(Function(x) x.GetPositivas(periodo)).Count()
         Dim negativas = alunos.SelectMany(Function(x) x.GetNegativas(periodo)).Count()
-        Return Percent(positivas, negativas)
+        Return Percent(positivas, positivas + negativas)
     End Function
     Public Function DaEscaloesAse(ByVal idTurma As String, ByVal tipo As TipoEnsino) As List(Of String)
         Dim alunos = DaAlunosTurma(idTurma, tipo)

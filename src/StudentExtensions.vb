@@ -641,11 +641,11 @@ Public Module StudentExtensions
         Dim d As New Dictionary(Of String, Double)
 
         For Each disciplina In disciplinas
-            ' Distinct students over a count of rates, unlike the Disciplina overload below, which
-            ' divides students by students. With 12 of 25 students holding 3 rates each, this is
-            ' Percent(12, 75), not Percent(12, 25).
+            ' Like the Disciplina overload below, distinct students over distinct students: 12 with
+            ' one of notas among 25 with one of todasNotas give Percent(12, 25), however many rates
+            ' each holds.
             Dim percentDisciplina = Utils.Percent(ComNotas(students, disciplina, periodo, notas).CountDistinct,
-                                            ContaTotalNotas(students, periodo, disciplina, todasNotas))
+                                            ComNotas(students, disciplina, periodo, todasNotas).CountDistinct)
             ' Strictly greater, so a discipline exactly at percentagem is left out. Indexer
             ' assignment means a repeated discipline name overwrites its entry instead of
             ' throwing.
@@ -1015,17 +1015,16 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function PercentagemComPositivas(students As IEnumerable(Of Student), periodo As PeriodsEnum) As Double
-        ' The numerator counts distinct students and the denominator counts rates, so the two are
-        ' in different units. With 20 students holding 8 rates each, 15 of them with a positive
-        ' rate: Percent(15, 160), not Percent(15, 20).
-        Return Utils.Percent(TotalAlunosComNotasPositivas(students, periodo), ContaTotalNotas(students, periodo))
+        ' Both sides count distinct students: those with a positive rate over those with any rate
+        ' in the period. With 20 students holding 8 rates each, 15 of them with a positive rate:
+        ' Percent(15, 20).
+        Return Utils.Percent(TotalAlunosComNotasPositivas(students, periodo), students.Where(Function(x) x.CountRatesAluno(periodo) > 0).CountDistinct)
     End Function
     <Extension()>
     Public Function PercentagemComPositivas(students As IEnumerable(Of Student), periodo As PeriodsEnum, disciplina As String) As Double
-        ' The numerator is distinct students with a positive rate in the discipline. The
-        ' denominator is every rate in that discipline, so a student with several module rates
-        ' adds several to the denominator but at most one to the numerator.
-        Return Utils.Percent(TotalAlunosComNotasPositivas(students, disciplina, periodo), ContaTotalNotas(students, periodo, disciplina))
+        ' Distinct students with a positive rate in the discipline over distinct students with any
+        ' rate in it, so a student with several module rates counts once on each side.
+        Return Utils.Percent(TotalAlunosComNotasPositivas(students, disciplina, periodo), students.Where(Function(x) x.ContaNotasDisciplina(periodo, disciplina) > 0).CountDistinct)
     End Function
 
     ''' <summary>

@@ -47,15 +47,15 @@ Public Module Utils
     End Function
 
     ''' <summary>
-    ''' Markers match as case-insensitive substrings anywhere in the value. Past them, only a value
-    ''' ending in A, B or C is a band: "A" is not empty, "4" is.
+    ''' Markers match as case-insensitive substrings anywhere in the trimmed value. Past them, only a
+    ''' value ending in A, B or C once trimmed is a band: "A " is not empty, "4" is.
     ''' </summary>
     Public Function ISEmptyAse(escalao As String) As Boolean
         If String.IsNullOrWhiteSpace(escalao) Then Return True
-        Dim vl As String = Trim(escalao)
+        Dim vl As String = escalao.Trim()
         Dim emp() As String = {EMPTY, "0", SEMESCALAO, " ", "<s/d>"}
         If vl.ContainsAny(emp) Then Return True
-        Dim ltr As String = escalao.Last.ToString.ToUpper
+        Dim ltr As String = vl.Last.ToString.ToUpper
         Dim isChar As Boolean = {"A", "B", "C"}.Contains(ltr)
         Return Not isChar
     End Function

@@ -114,6 +114,11 @@ Public Class AlunosListaTests
         ' Students over grades: Filipe counts once over his two module grades.
         Assert.Equal(50.0, al.PercentagemNotasPositivas("Programação", F))
         Assert.Equal(50.0, al.PercentagemNotasNegativas("Programação", F))
+        ' Students with a positive over students with a grade: the five graded in the 1st term, and Filipe once.
+        Assert.Equal(100.0, al.PercentagemComPositivas(F))
+        Assert.Equal(100.0, al.PercentagemComPositivas(F, "Programação"))
+        Assert.Equal(New Dictionary(Of String, Double) From {{"Programação", 100.0}},
+                     al.PercentagemComNotasDisciplinaSuperiorA({"Programação"}, F, 60, {"14"}, {"14", "8"}))
     End Sub
 
     <Fact> Public Sub MediasMinimoEMaximo()

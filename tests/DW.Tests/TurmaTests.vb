@@ -247,6 +247,8 @@ Public Class TurmaContextoTests
     Public Sub MediaTurmaComAse()
         ' Carla, 2nd period: 3, 2, 3.
         Assert.Equal(8.0 / 3.0, Dw().MediaTurmaComAse("1", S, "B", S, R), 9)
+        ' Carla, 1st period: 2-, 1- and 3, one positive of three grades.
+        Assert.Equal(100.0 / 3.0, Dw().PercentagemSucessoTurmaComAse("1", F, "B", F, R), 9)
     End Sub
 
     <Fact>
@@ -259,6 +261,13 @@ Public Class TurmaContextoTests
         ' Positive grades only: Ana 4, 3; Bruno 5, 5, 4.
         Assert.Equal(21.0 / 5.0, d.MediaTurmaHabilitacao("1", F, h, True, R), 9)
         Assert.Equal(14.0 / 3.0, d.MediaTurmaHabilitacao("1", F, h, False, R), 9)
+        ' Highest: of those six grades, one (Ana's Matemática) is negative.
+        Assert.Equal(500.0 / 6.0, d.PercentagemSucessoTurmaHabilitacao("1", F, h, True, R), 9)
+        Assert.Equal(100.0 / 6.0, d.PercentagemInsucessoTurmaHabilitacao("1", F, h, True, R), 9)
+        ' A 3 in the 1st period: Ana (listed twice), Carla and Duarte; only Ana's parents qualify.
+        Dim dupla = Escola.Criar()
+        dupla.Students.Add(dupla.Students(0))
+        Assert.Equal(100.0 / 3.0, Dw(dupla).PercentagemAlunosComNotaHabilitacoesPaisTurma("1", F, {"3"}, h, True, R), 9)
         ' With no qualification from 1 to 10, parents recorded as Outra are read as Outra.
         Dim outra = Novo("111", RegistrationSituationEnum.Registred)
         outra.Pais.AddRange({Pai(HabEnum.Outra), Pai(HabEnum.Outra)})
@@ -278,6 +287,8 @@ Public Class TurmaContextoTests
         ' Ana's and Carla's Licenciatura are recorded for the 1st period, but their current
         ' definitive period is the 2nd; only Bruno's is recorded there.
         Assert.Equal(1, Dw(wh).ContaAlunosAvaliadosComHabilitacaoTurmaEncarregadoDeEducacao("1", {HabEnum.Licenciatura}, F, R))
+        ' Ana's 1st-period grades, wanted Licenciatura: 4, 2- and 3.
+        Assert.Equal(200.0 / 3.0, Dw().PercentagenSucessoTurmaHabilitacaoEncarregadoDeEducacao("1", F, {HabEnum.Licenciatura}, R), 9)
     End Sub
 
     <Fact>

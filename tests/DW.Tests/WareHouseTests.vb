@@ -383,6 +383,8 @@ Public Class WareHouseLevelsAndUtilsTests
     <InlineData("10", True)>
     <InlineData("4", True)>
     <InlineData("b", False)>
+    <InlineData("A ", False)>
+    <InlineData("C" & vbLf, False)>
     Public Sub ISEmptyAse_MarcadoresEUltimaLetra(v As String, vazio As Boolean)
         Assert.Equal(vazio, Utils.ISEmptyAse(v))
     End Sub
