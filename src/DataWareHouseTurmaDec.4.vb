@@ -183,8 +183,8 @@ Partial Public Class DataWareHouseTurmaDec
 
     Public Function PercentagemNegativasAlunos(periodo As PeriodsEnum, listaNumerosProcesso As List(Of String), disciplina As String) As Double
         Dim alunosComNotas = ContaNegativasAlunosDisciplina(listaNumerosProcesso, disciplina, periodo)
-        ' The denominator counts grades in the subject for the listed students.
-        Return Utils.Percent(alunosComNotas, ContaNotasAlunos(listaNumerosProcesso, periodo, disciplina))
+        ' The denominator counts the listed students with a grade in the subject.
+        Return Utils.Percent(alunosComNotas, Students.Where(Function(x) x.Contaok(listaNumerosProcesso) AndAlso x.ContaNotas(periodo, disciplina) > 0).Count())
     End Function
 
     Private Function DataPeriodoInicioParaFaltas() As Date

@@ -1109,10 +1109,10 @@ Public Module StudentExtensions
         Dim d As New Dictionary(Of String, Double)
 
         For Each disciplina In disciplinas
-            ' Students with a negative in the discipline over the number of rates in it. Two rates
-            ' per student halves the result compared with a student-over-student ratio.
+            ' Distinct students with a negative in the discipline over distinct students with a
+            ' rate in it, so a student with two rates counts once on each side.
             Dim percentDisciplina = Utils.Percent(TotalComNegativas(students, disciplina, periodo),
-                                            ContaTotalNotas(students, periodo, disciplina))
+                                            students.Where(Function(x) x.ContaNotasDisciplina(periodo, disciplina) > 0).CountDistinct)
             ' Strictly greater; a discipline exactly at percentagem is not reported, and a
             ' repeated name overwrites its entry.
             If percentDisciplina > percentagem Then

@@ -68,8 +68,8 @@ Public Class AlunosPorProcessoTests
         Assert.Equal(100.0 / 3, dw.PercentagemNota(LevelEnum.Y7, F, lista, {"5"}), 9)
         ' Matemática: 101 and 103 fail, 3 grades.
         Assert.Equal(200.0 / 3, dw.PercentagemNegativasAlunos(F, lista, "Matemática"), 9)
-        ' Programação: one student failing over Filipe's two module grades.
-        Assert.Equal(50.0, dw.PercentagemNegativasAlunos(F, lista, "Programação"))
+        ' Programação: Filipe fails a module and counts once over his two module grades.
+        Assert.Equal(100.0, dw.PercentagemNegativasAlunos(F, lista, "Programação"))
     End Sub
 End Class
 
@@ -119,6 +119,8 @@ Public Class AlunosListaTests
         Assert.Equal(100.0, al.PercentagemComPositivas(F, "Programação"))
         Assert.Equal(New Dictionary(Of String, Double) From {{"Programação", 100.0}},
                      al.PercentagemComNotasDisciplinaSuperiorA({"Programação"}, F, 60, {"14"}, {"14", "8"}))
+        Assert.Equal(New Dictionary(Of String, Double) From {{"Programação", 100.0}},
+                     al.PercentagemNegativasDisciplinaSuperiorA({"Programação"}, F, 60))
     End Sub
 
     <Fact> Public Sub MediasMinimoEMaximo()
