@@ -19,7 +19,7 @@ Partial Public Class DataWareHouseTurmaDec
 
         ' Feteching data from persistence
 
-        For Each at As Student In Me.DaAlunosTurma(idTurma, If(CInt(periodo) > 3, PeriodsEnum.Third, periodo), tipo)
+        For Each at As Student In Me.DaAlunosTurma(idTurma, If(periodo > PeriodsEnum.Third, PeriodsEnum.Third, periodo), tipo)
 
             ' For periods above 3 the roster comes from the Third period, but the grade is still
             ' read for the requested period.
@@ -67,7 +67,7 @@ Partial Public Class DataWareHouseTurmaDec
     Public Function DaAlunosTransitaoAvaliadosTurma(idTurma As String, p As PeriodsEnum, tipo As TipoEnsino) As List(Of Student)
         ' Only periods numbered 3 or above have a pass or retain outcome. Earlier periods always
         ' return an empty list.
-        If CInt(p) < 3 Then
+        If p < PeriodsEnum.Third Then
             Return New List(Of Student)
         End If
 
@@ -93,7 +93,7 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function DaAlunosRetidoAvaliadosTurma(idTurma As String, p As PeriodsEnum, tipo As TipoEnsino) As List(Of Student)
-        If CInt(p) < 3 Then
+        If p < PeriodsEnum.Third Then
             Return New List(Of Student)
         End If
 

@@ -13,7 +13,7 @@ Partial Public Class DataWareHouseTurmaDec
 
         ' Terms past the third use the third term's assessed students, but each grade is still
         ' read for the requested term.
-        Dim avals = Me.DaAlunosAvaliadosTurma(idTurma, If(periodo > 3, PeriodsEnum.Third, periodo), tipo).Where(Function(a) a.IDAno = idAno)
+        Dim avals = Me.DaAlunosAvaliadosTurma(idTurma, If(periodo > PeriodsEnum.Third, PeriodsEnum.Third, periodo), tipo).Where(Function(a) a.IDAno = idAno)
         Dim notas As New Dictionary(Of String, Integer)
         Dim percentagens As New Dictionary(Of String, Double)
 

@@ -130,9 +130,9 @@ Public Structure LevelEnum
     ''' ID no defined level uses.
     ''' </summary>
     Public Shared Function GetLevelByOrderProfissional(ordem As Integer) As LevelEnum
-        If ordem = 14 Then Return Y10Pro
-        If ordem = 15 Then Return Y11Pro
-        If ordem = 16 Then Return Y12Pro
+        If ordem = Y10.ID Then Return Y10Pro
+        If ordem = Y11.ID Then Return Y11Pro
+        If ordem = Y12.ID Then Return Y12Pro
 
         Return Nothing
     End Function
@@ -141,9 +141,9 @@ Public Structure LevelEnum
     ''' Same mapping as GetLevelByOrderProfissional, onto the recorrente levels.
     ''' </summary>
     Public Shared Function GetLevelByOrderRecorrente(ordem As Integer) As LevelEnum
-        If ordem = 14 Then Return Y10Rec
-        If ordem = 15 Then Return Y11Rec
-        If ordem = 16 Then Return Y12Rec
+        If ordem = Y10.ID Then Return Y10Rec
+        If ordem = Y11.ID Then Return Y11Rec
+        If ordem = Y12.ID Then Return Y12Rec
 
         Return Nothing
     End Function

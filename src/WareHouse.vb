@@ -32,7 +32,7 @@ Partial Public Class WareHouse
     End Function
     Public Function DataPeriodoFim(p As PeriodsEnum, o As TipoOrganizacao) As Date
         ' Any period above 3 is treated as Third, so the end date is that of the last term.
-        If p > 3 Then
+        If p > PeriodsEnum.Third Then
             p = PeriodsEnum.Third
         End If
 
@@ -46,7 +46,7 @@ Partial Public Class WareHouse
     ''' </summary>
     Public Function DataPeriodoInicioProximoFimAnoLetivo(p As PeriodsEnum, o As TipoOrganizacao) As Date
 
-        If p > 3 Then
+        If p > PeriodsEnum.Third Then
             p = PeriodsEnum.Third
         End If
         Dim dt As Date
@@ -315,11 +315,11 @@ Partial Public Class WareHouse
     Public Function GetEscaloesASEAno(level As LevelEnum) As List(Of String)
         ' The literal "empty" marks a student without a support tier, so it is left out of the
         ' list.
-        Return Students.Where(Function(z) z.Matricula.LevelID = level.ID AndAlso z.Matricula.EscalaoAse <> "empty").[Select](Function(x) x.Matricula.EscalaoAse).Distinct().ToList()
+        Return Students.Where(Function(z) z.Matricula.LevelID = level.ID AndAlso z.Matricula.EscalaoAse <> Utils.EMPTY).[Select](Function(x) x.Matricula.EscalaoAse).Distinct().ToList()
     End Function
     Public Function GetEscaloesASETurma(idTurma As String) As List(Of String)
         ' Same rule as the per-level query, filtered by class ID instead.
-        Return Students.Where(Function(z) z.Matricula.IDClasse = idTurma AndAlso z.Matricula.EscalaoAse <> "empty").[Select](Function(x) x.Matricula.EscalaoAse).Distinct().ToList()
+        Return Students.Where(Function(z) z.Matricula.IDClasse = idTurma AndAlso z.Matricula.EscalaoAse <> Utils.EMPTY).[Select](Function(x) x.Matricula.EscalaoAse).Distinct().ToList()
     End Function
     Public Function GetDocentes(anos As LevelEnum(), nifEscola As String) As List(Of String)
         ' Teachers whose NIF equals the school's NIF are excluded.
