@@ -253,7 +253,7 @@ Partial Public Class DataWareHouseTurmaDec
                  h As HabEnum(), tipo As TipoEnsino) As Double
         ' Like MediaTurmaHabilitacao, only positive, non-empty grades across all subjects
         ' enter the mean.
-        Return DaAlunosComHabilitacaoTurmaEncarregadoDeEducacao(idTurma, h, periodo, tipo).Select(Function(x) x).SelectMany(
+        Return DaAlunosComHabilitacaoTurmaEncarregadoDeEducacao(idTurma, h, periodo, tipo).SelectMany(
           Function(x) x.DaNotas(periodo).Where(Function(n) n.Positive And Not n.IsEmpty()).
               Select(Function(j) Utils.GetScoreFromString(j.Classification))
       ).Mean()

@@ -150,13 +150,13 @@ Partial Public Class DataWareHouseTurmaDec
         Return DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Matricula.EscalaoAse = escalaoAse).ToList()
     End Function
     Public Function MediaTurmaComAse(ByVal idTurma As String, ByVal periodo As PeriodsEnum, ByVal escalaoAse As String, ByVal p As PeriodsEnum, ByVal tipo As TipoEnsino) As Double
-        Return Mean(DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Select(Function(x) x).SelectMany(Function(x) x.GetValues(periodo)))
+        Return Mean(DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).SelectMany(Function(x) x.GetValues(periodo)))
     End Function
     Public Function MediaTurma(ByVal idTurma As String, ByVal periodo As PeriodsEnum, ByVal tipo As TipoEnsino) As Double
         ' The mean pools every grade value of every student rather than averaging per student, so
         ' students with more grades weigh more. Grades 10 and 12 for one student and 16 for
         ' another give 38 / 3 ≈ 12.67, not (11 + 16) / 2 = 13.5.
-        Return Mean(DaAlunosTurma(idTurma, periodo, tipo).Select(Function(x) x).SelectMany(Function(x) x.GetValues(periodo)))
+        Return Mean(DaAlunosTurma(idTurma, periodo, tipo).SelectMany(Function(x) x.GetValues(periodo)))
     End Function
     Public Function PercentagemSucessoTurmaComAse(ByVal idTurma As String, ByVal periodo As PeriodsEnum, ByVal escalaoAse As String, ByVal p As PeriodsEnum, ByVal tipo As TipoEnsino) As Double
         Dim alunos = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo)

@@ -9,12 +9,12 @@ Public Module Utils
     Public Function Percent(ByVal divdendo As Double, ByVal divisor As Double) As Double
         ' A zero divisor gives 0 instead of Infinity or NaN. Example: 3 of 12 gives 25.
         If divisor = 0 Then Return 0
-        Return (CDbl(divdendo) / CDbl(divisor)) * 100.0
+        Return (divdendo / divisor) * 100.0
     End Function
 
     Public Function Divid(ByVal divdendo As Double, ByVal divisor As Double) As Double
         If divisor = 0 Then Return 0
-        Return CDbl(divdendo) / CDbl(divisor)
+        Return divdendo / divisor
     End Function
     ''' <summary>
     ''' Builds a numeric format string: 2 gives "0.00", 0 gives "0".

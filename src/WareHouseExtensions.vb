@@ -101,7 +101,7 @@ Public Module WareHouseExtensions
         If warehouse.Apoios Is Nothing Then
             Return New List(Of ApoiosWareHouse.Apoio)
         End If
-        Dim result = warehouse.Apoios.Apoios.Where(Function(d) d.NumeroProcesso = aluno.Number.ToString()).ToList()
+        Dim result = warehouse.Apoios.Apoios.Where(Function(d) d.NumeroProcesso = aluno.Number).ToList()
         If result Is Nothing Then
             Return New List(Of ApoiosWareHouse.Apoio)
         End If
