@@ -65,8 +65,7 @@ Public Class DataWareHouseEscolaDec
         ' Retention is only reported for the third period; any other period yields an empty list
         ' rather than null.
         If p <> PeriodsEnum.Third Then Return New List(Of Entities.Student)
-        Dim alunos = Me.DaAlunos(escola)
-        Return alunos.Where(Function(x) Not x.Matricula.Aproved).ToList()
+        Return Me.DaAlunos(escola).Where(Function(x) Not x.Matricula.Aproved).ToList()
     End Function
 
     Public Function DaAlunosComAse(escola As String) As List(Of Entities.Student)

@@ -331,7 +331,6 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function ContaExamesTurma(idTurma As String, disciplina As String, tipo As TipoEnsino) As Integer
-        Dim toReturn As Integer
         Dim exames As Integer = 0
 
         For Each m As Student In Me.DaAlunosTurma(idTurma, tipo)
@@ -351,9 +350,7 @@ Partial Public Class DataWareHouseTurmaDec
             exames += 1
         Next
 
-        toReturn = exames
-
-        Return toReturn
+        Return exames
     End Function
 
     Public Function ContaTotalNotasTurmaDisciplina(idTurma As String, disciplina As String, periodo As PeriodsEnum, tipo As TipoEnsino) As Integer

@@ -10,15 +10,13 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function ContaAlunosComNotaAnoHabilitacaoPaisTurma(idTurma As String, p As PeriodsEnum, nota() As String, h() As HabEnum, habilitacaoMaisAlta As Boolean, tipo As TipoEnsino) As Integer
-        Dim students As List(Of Student) = DaAlunosComNota(idTurma, p, nota, tipo)
-        Return ContaAlunosComHabilitacaoTurma(idTurma, students, h, habilitacaoMaisAlta)
+        Return ContaAlunosComHabilitacaoTurma(idTurma, DaAlunosComNota(idTurma, p, nota, tipo), h, habilitacaoMaisAlta)
     End Function
 
     Public Function ContaAlunosAvaliadosComHabilitacaoTurma(idTurma As String,
                                                             h As HabEnum(), habilitacaoMaisAlta As Boolean,
                                                             p As PeriodsEnum, tipo As TipoEnsino) As Integer
-        Dim students As List(Of Student) = DaAlunosAvaliadosTurma(idTurma, p, tipo)
-        Return ContaAlunosComHabilitacaoTurma(idTurma, students, h, habilitacaoMaisAlta)
+        Return ContaAlunosComHabilitacaoTurma(idTurma, DaAlunosAvaliadosTurma(idTurma, p, tipo), h, habilitacaoMaisAlta)
     End Function
 
     Private Function ContaAlunosComHabilitacaoTurma(idTurma As String, students As List(Of Student), h As HabEnum(), habilitacaoMaisAlta As Boolean) As Integer

@@ -71,21 +71,15 @@ Partial Public Class DataWareHouseTurmaDec
 
 
     Public Function PercentagemAlunosComNotaComComputadorTurma(ByVal idTurma As String, ByVal p As PeriodsEnum, ByVal nota As String(), ByVal tipo As TipoEnsino) As Double
-        Dim total As Integer = ContaTotalNotasTurmaAlunosComPC(idTurma, p, nota, tipo)
-        Dim positivasComInternet As Integer = ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo)
-        Return Percent(total, positivasComInternet)
+        Return Percent(ContaTotalNotasTurmaAlunosComPC(idTurma, p, nota, tipo), ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo))
     End Function
 
     Public Function PercentagemAlunosComNotaComComputadorInternetTurma(ByVal idTurma As String, ByVal p As PeriodsEnum, ByVal nota As String(), ByVal tipo As TipoEnsino) As Double
-        Dim total As Integer = ContaTotalNotasTurmaAlunosComPCInternet(idTurma, p, nota, tipo)
-        Dim positivasComInternet As Integer = ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo)
-        Return Percent(total, positivasComInternet)
+        Return Percent(ContaTotalNotasTurmaAlunosComPCInternet(idTurma, p, nota, tipo), ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo))
     End Function
 
     Public Function PercentagemAlunosComNotaSemComputadorInternetTurma(ByVal idTurma As String, ByVal p As PeriodsEnum, ByVal nota As String(), ByVal tipo As TipoEnsino) As Double
-        Dim total As Integer = ContaTotalNotasTurmaAlunosSemPCSemInternet(idTurma, p, nota, tipo)
-        Dim positivasComInternet As Integer = ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo)
-        Return Percent(total, positivasComInternet)
+        Return Percent(ContaTotalNotasTurmaAlunosSemPCSemInternet(idTurma, p, nota, tipo), ContaNotasTurmaAlunosAvaliados(idTurma, p, nota, tipo))
     End Function
 
 
@@ -166,9 +160,8 @@ Partial Public Class DataWareHouseTurmaDec
         Return Percent(positivas, positivas + negativas)
     End Function
     Public Function DaEscaloesAse(ByVal idTurma As String, ByVal tipo As TipoEnsino) As List(Of String)
-        Dim alunos = DaAlunosTurma(idTurma, tipo)
         ' Default string equality makes tiers that differ only in case count as separate entries.
-        Return alunos.Select(Function(x) x.Matricula.EscalaoAse).Distinct().ToList
+        Return DaAlunosTurma(idTurma, tipo).Select(Function(x) x.Matricula.EscalaoAse).Distinct().ToList
     End Function
     Private Function DaAlunosTurmaComAseENota(ByVal idTurma As String, ByVal p As PeriodsEnum, ByVal nota As String(), ByVal escalaoAse As String, ByVal tipo As TipoEnsino) As List(Of Entities.Student)
         Dim result As New List(Of Entities.Student)

@@ -27,18 +27,16 @@ Partial Public Class DataWareHouseTurmaDec
     ''' per student inside the filters.
     ''' </summary>
     Public Function GetSituacoes() As List(Of RegistrationSituationEnum)
-        Dim situacoes = {RegistrationSituationEnum.Registred, RegistrationSituationEnum.Transfered,
+        Return {RegistrationSituationEnum.Registred, RegistrationSituationEnum.Transfered,
                        RegistrationSituationEnum.AnnulledRegistration, RegistrationSituationEnum.AdmittedToExam,
                        RegistrationSituationEnum.Improvement,
                        RegistrationSituationEnum.ExcludedForAbsences, RegistrationSituationEnum.Assistant}.ToList()
-        Return situacoes
     End Function
 
     Public Function ContaAlunosTurma(ByVal idTurma As String, ByVal tipoEnsino As TipoEnsino) As Integer
         ' Counts distinct student numbers, so a student with several records in the class
         ' counts once.
-        Dim count = DaAlunosTurma(idTurma, tipoEnsino).Select(Function(x) x.Number).Distinct.Count()
-        Return count
+        Return DaAlunosTurma(idTurma, tipoEnsino).Select(Function(x) x.Number).Distinct.Count()
     End Function
 
     Public Function GetDisciplinesTurmaComExame(idClasse As Integer, tipo As TipoEnsino) As List(Of String)
@@ -56,10 +54,8 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function ContaAlunosTurmaSemMT(ByVal idTurma As String, ByVal tipoEnsino As TipoEnsino) As Integer
-        Dim count =
-                DaAlunosTurma(idTurma, tipoEnsino).Where(
+        Return DaAlunosTurma(idTurma, tipoEnsino).Where(
                     Function(x) GetSituacoes().Contains(x.Matricula.Situation)).Select(Function(x) x.Number).Distinct.Count()
-        Return count
     End Function
 
     Public Function DaAlunosTurmaSemMT(ByVal idTurma As String, ByVal tipoEnsino As TipoEnsino) As List(Of Student)
@@ -83,20 +79,16 @@ Partial Public Class DataWareHouseTurmaDec
         Dim students = DaAlunosTurmaComDisciplina(idTurma, disciplina, p, tipo)
         ' Counts subject entries named disciplina, not students: two students with that
         ' subject, one holding it twice, give 3.
-        Dim matriculas = students.SelectMany(Function(x) x.Disciplinas).Count(Function(x) x.Nome = disciplina)
-        Return matriculas
+        Return students.SelectMany(Function(x) x.Disciplinas).Count(Function(x) x.Nome = disciplina)
     End Function
 
     Public Function ContaAlunosTurmaGenero(ByVal idTurma As String, ByVal genero As GenderEnum, ByVal tipo As TipoEnsino) As Integer
-        Dim count = DaAlunosTurmaGenero(idTurma, genero, tipo).Select(Function(x) x.Number).Distinct.Count()
-        Return count
+        Return DaAlunosTurmaGenero(idTurma, genero, tipo).Select(Function(x) x.Number).Distinct.Count()
     End Function
 
     Public Function ContaAlunosTurmaGeneroSemMT(ByVal idTurma As String, ByVal genero As GenderEnum, ByVal tipo As TipoEnsino) As Integer
-        Dim count =
-                DaAlunosTurmaGenero(idTurma, genero, tipo).Where(
+        Return DaAlunosTurmaGenero(idTurma, genero, tipo).Where(
                     Function(x) GetSituacoes().Contains(x.Matricula.Situation)).Select(Function(x) x.Number).Distinct.Count()
-        Return count
     End Function
 
     Public Function PercentagemAlunosTurmaGenero(ByVal idTurma As String, ByVal genero As GenderEnum, ByVal tipo As TipoEnsino) As Double
@@ -107,9 +99,8 @@ Partial Public Class DataWareHouseTurmaDec
 
     Public Function ContaAlunoAvaliadosTurmaGenero(ByVal idTurma As String, ByVal genero As GenderEnum, p As PeriodsEnum,
                                                    tipo As TipoEnsino) As Integer
-        Dim count = DaAlunosTurmaGeneroComSituacaoMatricula(idTurma, genero, p, tipo).Select(Function(x) x.Number).
+        Return DaAlunosTurmaGeneroComSituacaoMatricula(idTurma, genero, p, tipo).Select(Function(x) x.Number).
             Distinct.Count()
-        Return count
     End Function
 
 
@@ -131,43 +122,35 @@ Partial Public Class DataWareHouseTurmaDec
     Private Function ContaTotalNotasNumericasTurma(ByVal idTurma As String, periodo As PeriodsEnum, tipo As TipoEnsino) As Integer
         ' Sums each student's count of negative numeric grades for the period, so a student
         ' with 3 negatives adds 3.
-        Dim soma = DaAlunosAvaliadosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(periodo))
-        Return soma
+        Return DaAlunosAvaliadosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(periodo))
     End Function
 
     Private Function ContaNotasTurmaGenero(ByVal idTurma As String, ByVal periodo As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
+        Return DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
             Function(x) x.Matricula.GetNegativaNumber(periodo))
-        Return soma
     End Function
 
     Private Function ContaPositivasTurmaGenero(ByVal idTurma As String, ByVal periodo As PeriodsEnum, g As GenderEnum, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
+        Return DaAlunosTurmaGenero(idTurma, g, tipo).Sum(
             Function(x) x.Matricula.GetPositivaNumber(periodo))
-        Return soma
     End Function
 
     Private Function ContaTotalNotasTurmaNaoNumericas(ByVal idTurma As String, periodo As PeriodsEnum, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaString(periodo))
-
-        Return soma
+        Return DaAlunosTurma(idTurma, periodo, tipo).Sum(Function(x) x.Matricula.GetNegativaString(periodo))
     End Function
 
     Private Function ContaNotasTurmaComAseENota(ByVal idTurma As String, p As PeriodsEnum, nota As String(), escalaoAse As String, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaComAseENota(idTurma, p, nota, escalaoAse, tipo).Sum(
+        Return DaAlunosTurmaComAseENota(idTurma, p, nota, escalaoAse, tipo).Sum(
             Function(x) x.Matricula.GetNegativaNumber(p))
-        Return soma
     End Function
 
     Private Function ContaNotasTurmaComAse(ByVal idTurma As String, p As PeriodsEnum, escalaoAse As String, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(p))
-        Return soma
+        Return DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(Function(x) x.Matricula.GetNegativaNumber(p))
     End Function
 
     Private Function ContaNotasTurmaComApoio(ByVal idTurma As String, p As PeriodsEnum, escalaoAse As String, tipo As TipoEnsino) As Integer
-        Dim soma = DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(
+        Return DaAlunosTurmaComAse(idTurma, escalaoAse, tipo).Sum(
                 Function(x) x.Matricula.GetNegativaNumber(p))
-        Return soma
     End Function
 
 
@@ -179,20 +162,17 @@ Partial Public Class DataWareHouseTurmaDec
     ''' <returns></returns>
     Public Function ContaAlunosAvaliadosTurma(ByVal idTurma As String, p As PeriodsEnum, tipo As TipoEnsino) As Integer
         ' Counts list entries, not distinct student numbers.
-        Dim count = DaAlunosAvaliadosTurma(idTurma, p, tipo).Count
-        Return count
+        Return DaAlunosAvaliadosTurma(idTurma, p, tipo).Count
     End Function
 
     Public Function ContaAlunosNaoAvaliadosTurma(ByVal idTurma As String, p As PeriodsEnum, tipo As TipoEnsino) As Integer
-        Dim count = DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Count
-        Return count
+        Return DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Count
     End Function
 
     Public Function ContaAlunosNaoAvaliadosTurmaGenero(ByVal idTurma As String, p As PeriodsEnum, tipo As TipoEnsino, g As GenderEnum) As Integer
         ' Applies the gender filter to the not-assessed students, so this counts only students
         ' who are both unassessed and of gender g.
-        Dim count = DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Sexo = g).Count()
-        Return count
+        Return DaAlunosNaoAvaliadosTurma(idTurma, p, tipo).Where(Function(x) x.Sexo = g).Count()
     End Function
 
     Public Function PercentagemAlunosNaoAvaliadosTurmaGenero(ByVal idTurma As String, p As PeriodsEnum, tipo As TipoEnsino, g As GenderEnum) As Double
@@ -204,10 +184,9 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Public Function DaAlunosTurma(ByVal idTurma As String, tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma)) _
+        Return Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma)) _
             .Where(Function(x) x.Matricula.Tipo = tipo) _
             .ToList
-        Return ListaAlunos
     End Function
 
 
@@ -216,11 +195,10 @@ Partial Public Class DataWareHouseTurmaDec
         ' The comparison is strict, so a student enrolled on the period's end date is
         ' excluded.
         Dim dataFim = DataPeriodoFim(p, idTurma)
-        Dim ListaAlunos = Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma) _
+        Return Students.Where(Function(student) ISSameClass(student.Matricula.IDClasse, idTurma) _
                                                             AndAlso student.Matricula.Tipo = tipo _
                                                             AndAlso student.Matricula.Data < dataFim) _
             .ToList
-        Return ListaAlunos
     End Function
 
 
@@ -236,28 +214,24 @@ Partial Public Class DataWareHouseTurmaDec
         ' Only students assessed in period p can be retained; among them, those whose
         ' enrolment is not approved.
         Dim listaCandidatos = DaAlunosAvaliadosTurma(idTurma, p, tipo)
-        Dim list = listaCandidatos.Where(Function(x) Not x.Matricula.Aproved).ToList()
-        Return list
+        Return listaCandidatos.Where(Function(x) Not x.Matricula.Aproved).ToList()
     End Function
 
     Private Function DaAlunosTurmaGenero(ByVal idTurma As String, ByVal genero As GenderEnum, tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = DaAlunosTurma(idTurma, tipo).Where(Function(student) student.Sexo = genero).ToList()
-        Return ListaAlunos
+        Return DaAlunosTurma(idTurma, tipo).Where(Function(student) student.Sexo = genero).ToList()
     End Function
 
     Public Function DaAlunosTurmaGeneroComSituacaoMatricula(ByVal idTurma As String, ByVal genero As GenderEnum, p As PeriodsEnum,
                                                             tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(
+        Return DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(
             Function(student) student.Sexo = genero).ToList()
-        Return ListaAlunos
     End Function
 
 
     Private Function DaAlunosComHabilitacaoTurma(ByVal idTurma As String, h As HabEnum(), habilitacaoMaisAlta As Boolean, p As PeriodsEnum,
                                                  tipo As TipoEnsino) As List(Of Student)
-        Dim ListaAlunos = DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(
+        Return DaAlunosAvaliadosTurma(idTurma, p, tipo).Where(
             Function(student) student.ISInHabilitacoes(h, habilitacaoMaisAlta)).ToList()
-        Return ListaAlunos
     End Function
 
     ''' <summary>

@@ -234,9 +234,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function GetNomesDisciplinasComNotas(students As IEnumerable(Of Student), periodo As PeriodsEnum, notas As String()) As List(Of String)
-        Dim l = GetDisciplinasComNotas(students, periodo, notas)
-
-        Return l.Select(Function(x) x.Nome).Distinct.ToList
+        Return GetDisciplinasComNotas(students, periodo, notas).Select(Function(x) x.Nome).Distinct.ToList
     End Function
 
     ''' <summary>
@@ -248,9 +246,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function GetSiglasDisciplinasComNotas(students As IEnumerable(Of Student), periodo As PeriodsEnum, notas As String()) As List(Of String)
-        Dim l = GetDisciplinasComNotas(students, periodo, notas)
-
-        Return l.Select(Function(x) x.Sigla).Distinct.ToList
+        Return GetDisciplinasComNotas(students, periodo, notas).Select(Function(x) x.Sigla).Distinct.ToList
     End Function
 
     ''' <summary>
@@ -439,8 +435,7 @@ Public Module StudentExtensions
         For Each s In students
             ' One entry per student, in the order given, whatever the discipline rate string
             ' holds, so the array length equals the number of students.
-            Dim rt = s.GetDisciplineRateString(p, disciplina)
-            l.Add(rt)
+            l.Add(s.GetDisciplineRateString(p, disciplina))
         Next
         Return l.ToArray
     End Function
@@ -864,8 +859,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function MediaNotasNumericas(students As IEnumerable(Of Student), disciplina As String, periodo As PeriodsEnum) As Double
-        Dim cc = GetNotasNumericasToArray(students, periodo, disciplina)
-        Return cc.Mean()
+        Return GetNotasNumericasToArray(students, periodo, disciplina).Mean()
 
     End Function
 
@@ -879,8 +873,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function MediaNotasNumericas(students As IEnumerable(Of Student), disciplina As String, periodo As PeriodsEnum, codModulo As String) As Double
-        Dim cc = GetNotasNumericasToArray(students, periodo, disciplina, codModulo)
-        Return cc.Mean()
+        Return GetNotasNumericasToArray(students, periodo, disciplina, codModulo).Mean()
 
     End Function
     ''' <summary>
@@ -891,8 +884,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function MediaNotasNumericas(students As IEnumerable(Of Student), periodo As PeriodsEnum) As Double
-        Dim cc = GetNotasNumericasToArray(students, periodo)
-        Return cc.Mean()
+        Return GetNotasNumericasToArray(students, periodo).Mean()
 
     End Function
     ''' <summary>
@@ -903,8 +895,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function MediaNotasNumericas(students As IEnumerable(Of Student), periodo As PeriodsEnum, notas As String()) As Double
-        Dim cc = GetNotasNumericasToArray(students, periodo, notas)
-        Return cc.Mean()
+        Return GetNotasNumericasToArray(students, periodo, notas).Mean()
     End Function
     ''' <summary>
     ''' Retorna a media de todas disciplinas do periodo passado ignorando as disciplinas a ser ignoradas
@@ -914,8 +905,7 @@ Public Module StudentExtensions
     ''' <returns></returns>
     <Extension()>
     Public Function MediaNotasNumericasIgnoraDisciplinas(students As IEnumerable(Of Student), periodo As PeriodsEnum, disciplinasToIgnore As String()) As Double
-        Dim cc = GetNotasNumericasIgnoraDisciplinasToArray(students, periodo, disciplinasToIgnore)
-        Return cc.Mean()
+        Return GetNotasNumericasIgnoraDisciplinasToArray(students, periodo, disciplinasToIgnore).Mean()
 
     End Function
     <Extension()>

@@ -147,16 +147,12 @@ Partial Public Class WareHouse
         Return GetClasses(New LevelEnum() {idAno})
     End Function
     Public Function GetLevels() As List(Of LevelEnum)
-        Dim result As List(Of LevelEnum) = New List(Of LevelEnum)()
         ' Only levels of regular classes are listed.
-        result = Turmas.Where(Function(x) x.TipoEnsino = TipoEnsino.Regular).[Select](Function(x) x.Level).Distinct().ToList()
-        Return result
+        Return Turmas.Where(Function(x) x.TipoEnsino = TipoEnsino.Regular).[Select](Function(x) x.Level).Distinct().ToList()
     End Function
 
     Public Function GetLevelsComProfissional() As List(Of LevelEnum)
-        Dim result As List(Of LevelEnum) = New List(Of LevelEnum)()
-        result = Turmas.Select(Function(x) x.Level).Distinct().ToList()
-        Return result
+        Return Turmas.Select(Function(x) x.Level).Distinct().ToList()
     End Function
 
     ''' <summary>

@@ -173,9 +173,8 @@ Public Module WareHouseExtensions
         ' carries the highest period asked for.
         Dim result As New WareHouse.AulasPrevistasDadas(CInt(idTurma), disciplina, p.Max(), 0, 0, 0)
         For Each item In p
-            Dim periodo = item
             ' Only the first matching row per period is summed.
-            Dim previstasDadas As WareHouse.AulasPrevistasDadas = warehouse.GetPrevistasDadas(tipoEnsino, Function(x) x.IDTurma = CInt(idTurma) AndAlso x.Disciplina = disciplina AndAlso x.Periodo = periodo).FirstOrDefault()
+            Dim previstasDadas As WareHouse.AulasPrevistasDadas = warehouse.GetPrevistasDadas(tipoEnsino, Function(x) x.IDTurma = CInt(idTurma) AndAlso x.Disciplina = disciplina AndAlso x.Periodo = item).FirstOrDefault()
             If previstasDadas IsNot Nothing Then
                 list.Add(previstasDadas)
             End If
