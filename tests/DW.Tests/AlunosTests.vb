@@ -11,7 +11,7 @@ Friend Module AlunosAux
     End Function
 End Module
 
-' Job 13: year and level views.
+' Year and level views.
 Public Class AlunosAnoENivelTests
 
     <Fact> Public Sub VistasDoAnoEDoNivel()
@@ -56,7 +56,7 @@ Public Class AlunosAnoENivelTests
     End Sub
 End Class
 
-' Job 14: students by process-number list.
+' Students by process-number list.
 Public Class AlunosPorProcessoTests
 
     <Fact> Public Sub ContagensEPercentagensPorListaDeProcessos()
@@ -73,7 +73,7 @@ Public Class AlunosPorProcessoTests
     End Sub
 End Class
 
-' Job 15: student-list analytics in StudentExtensions.
+' Student-list analytics in StudentExtensions.
 Public Class AlunosListaTests
 
     <Fact> Public Sub FiltrosDeMatriculaESituacao()
@@ -158,7 +158,7 @@ Public Class AlunosListaTests
     End Sub
 End Class
 
-' Job 16: absence-limit reports.
+' Absence-limit reports.
 Public Class AlunosFaltasTests
 
     <Fact> Public Sub RelatoriosDeLimitesDeFaltasPorDisciplina()
@@ -239,7 +239,7 @@ Public Class AlunosFaltasTests
     End Sub
 End Class
 
-' Job 17: grade report over a student list.
+' Grade report over a student list.
 Public Class AlunosRelatorioNotasTests
 
     <Fact> Public Sub RelatorioDeNotasDaLista()
@@ -262,7 +262,7 @@ Public Class AlunosRelatorioNotasTests
     End Sub
 End Class
 
-' Rules the jobs rest on.
+' Rules the reports above rest on.
 Public Class AlunosRegrasTests
 
     <Fact> Public Sub LimitesDasDatasDeMatriculaESituacao()

@@ -23,7 +23,7 @@ Friend Module TurmaAjuda
     End Function
 End Module
 
-' 7. Roster, situations, transitions and retentions, by gender.
+' Roster, situations, transitions and retentions, by gender.
 Public Class TurmaAlunosTests
 
     <Fact>
@@ -94,7 +94,7 @@ Public Class TurmaAlunosTests
 
 End Class
 
-' 8. Grade statistics of a subject.
+' Grade statistics of a subject.
 Public Class TurmaNotasDisciplinaTests
 
     <Fact>
@@ -173,7 +173,7 @@ Public Class TurmaNotasDisciplinaTests
 
 End Class
 
-' 9. Negatives.
+' Negatives.
 Public Class TurmaNegativasTests
 
     <Fact>
@@ -230,7 +230,7 @@ Public Class TurmaNegativasTests
 
 End Class
 
-' 10. Results by background.
+' Results by background.
 Public Class TurmaContextoTests
 
     <Fact>
@@ -301,7 +301,7 @@ Public Class TurmaContextoTests
 
 End Class
 
-' 11. Behaviour records.
+' Behaviour records.
 Public Class TurmaComportamentoTests
 
     <Fact>
@@ -333,7 +333,7 @@ Public Class TurmaComportamentoTests
 
 End Class
 
-' 12. Merit board.
+' Merit board.
 Public Class TurmaQuadroDeMeritoTests
 
     <Fact>
@@ -372,7 +372,7 @@ Public Class TurmaQuadroDeMeritoTests
 
 End Class
 
-' Rules and branches the jobs rest on.
+' Rules and branches the class queries rest on.
 Public Class TurmaRegrasTests
 
     <Fact>
