@@ -225,7 +225,7 @@ Partial Public Class DataWareHouseTurmaDec
     End Function
 
     Private Function GetOrganizacaoByTurma(idTurma As String) As TipoOrganizacao
-        Dim l As Classe = Turmas.FirstOrDefault(Function(x) x.Id = idTurma)
+        Dim l As Classe = Turmas.FirstOrDefault(Function(x) x.ID = idTurma)
         If Not l Is Nothing Then Return l.Organizacao
         Return TipoOrganizacao.Periodos
 

@@ -200,7 +200,7 @@ Partial Public Class DataWareHouseTurmaDec
         For Each t In Turmas
             ' The first period and regular teaching are fixed here, whatever the caller's context.
             ' Levels are deduplicated per class, then again across all classes.
-            Result.AddRange(DaAlunosAvaliadosTurma(t.ID, PeriodsEnum.First, TipoEnsino.Regular).Select(Function(x) x.Matricula.Level).Distinct())
+            result.AddRange(DaAlunosAvaliadosTurma(t.ID, PeriodsEnum.First, TipoEnsino.Regular).Select(Function(x) x.Matricula.Level).Distinct())
         Next
         Return result.Distinct.ToList()
     End Function

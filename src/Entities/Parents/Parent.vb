@@ -27,8 +27,6 @@ Namespace Entities.Parents
             Me.CodigoProfissao = codigoProfissao.ToString()
             Me.ConcelhoNat = naturalidadeConcelho
 
-            Me.ConcelhoNat = naturalidadeConcelho
-
 
         End Sub
 
